@@ -104,6 +104,7 @@ Public Class Form1
 
 
                         End If
+                    End If
 
                         fl = New IO.FileInfo(arg(0))
 
@@ -154,7 +155,6 @@ Public Class Form1
                             End If
 
                         End If
-                    End If
                 Else
                     '指定されたファイルなし
                     strErrMsg = "指定されたファイルが存在しません"
