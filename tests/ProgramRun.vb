@@ -1,13 +1,13 @@
 Imports System.Reflection
+
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
-
-
 
 ' Starts ZenvaVex as users start it, in a process of its own with the test's command line and
 ' HOME (Mono keeps the current user's registry under $HOME/.mono/registry). Mono has no UI
 ' automation, so a test that answers windows runs this assembly instead: it starts ZenvaVex.exe
 ' in an application domain of its own and runs the named driver beside it, which finds the
-' program's windows through a message filter and prints what it reads to the test.
+' program's windows through a message filter and prints what it reads to the test. A driver may
+' also run alone, to call the mail part as a program does.
 Public Module ProgramRun
 
     Private ReadOnly m_forms As New List(Of Form)
@@ -31,16 +31,29 @@ Public Module ProgramRun
     ' Runs the program to its end and returns what the driver printed; without a driver,
     ' ZenvaVex.exe itself is started.
     Public Function Run(ByVal home As String, ByVal driver As String, ByVal ParamArray args() As String) As String
+        Return Start(home, driver, False, args)
+    End Function
+
+    ' Runs the driver alone, in a process of its own, and returns what it printed.
+    Public Function RunAlone(ByVal home As String, ByVal driver As String) As String
+        Return Start(home, driver, True, {})
+    End Function
+
+    Private Function Start(ByVal home As String, ByVal driver As String, ByVal alone As Boolean, ByVal args() As String) As String
         Dim exe As String = If(driver Is Nothing, "ZenvaVex.exe", IO.Path.GetFileName(GetType(ProgramRun).Assembly.Location))
         Dim info As New ProcessStartInfo("mono", """" & IO.Path.Combine(AppContext.BaseDirectory, exe) & """ " & String.Join(" ", args))
         info.UseShellExecute = False
         info.RedirectStandardOutput = True
+        info.RedirectStandardError = True
+        info.WorkingDirectory = home
         info.EnvironmentVariables("HOME") = home
         info.EnvironmentVariables("ZENVAVEX_TEST_DRIVER") = driver
+        info.EnvironmentVariables("ZENVAVEX_TEST_ALONE") = alone.ToString()
         Using objProcess As Process = Process.Start(info)
             Dim output As Task(Of String) = objProcess.StandardOutput.ReadToEndAsync()
+            Dim errors As Task(Of String) = objProcess.StandardError.ReadToEndAsync()
             If Not objProcess.WaitForExit(60000) Then objProcess.Kill()
-            Assert.True(objProcess.HasExited AndAlso objProcess.ExitCode = 0, "ZenvaVex did not end well: " & output.Result)
+            Assert.True(objProcess.HasExited AndAlso objProcess.ExitCode = 0, "ZenvaVex did not end well: " & output.Result & errors.Result)
             Return output.Result
         End Using
     End Function
@@ -48,33 +61,38 @@ Public Module ProgramRun
     <STAThread>
     Public Sub Main(ByVal args() As String)
         Dim domain As AppDomain = AppDomain.CreateDomain("ZenvaVex", Nothing, AppDomain.CurrentDomain.SetupInformation)
-        domain.DoCallBack(AddressOf StartDriver)
-        domain.ExecuteAssembly(IO.Path.Combine(AppContext.BaseDirectory, "ZenvaVex.exe"), args)
+        If Environment.GetEnvironmentVariable("ZENVAVEX_TEST_ALONE") = "True" Then
+            domain.DoCallBack(AddressOf RunDriverAlone)
+        Else
+            domain.DoCallBack(AddressOf StartDriver)
+            domain.ExecuteAssembly(IO.Path.Combine(AppContext.BaseDirectory, "ZenvaVex.exe"), args)
+        End If
+    End Sub
+
+    Private Sub RunDriverAlone()
+        Application.AddMessageFilter(New FormSpy())
+        ' Opens the display before the driver starts a thread of its own: opening it while another
+        ' thread first reaches the window classes fails at times.
+        Application.DoEvents()
+        RunDriver()
     End Sub
 
     Private Sub StartDriver()
-        Dim driver As String() = Environment.GetEnvironmentVariable("ZENVAVEX_TEST_DRIVER").Split("."c)
-        Dim method As MethodInfo = Type.GetType("ZenvaVex.Tests." & driver(0)).GetMethod(driver(1))
-        WatchForms()
-        Dim thread As New Threading.Thread(
-            Sub()
-                Try
-                    method.Invoke(Nothing, Nothing)
-                Catch ex As Threading.ThreadAbortException
-                Catch ex As Exception
-                    Console.WriteLine(ex.ToString())
-                    Environment.Exit(1)
-                End Try
-            End Sub)
+        Application.AddMessageFilter(New FormSpy())
+        Dim thread As New Threading.Thread(AddressOf RunDriver)
         thread.IsBackground = True
         thread.Start()
     End Sub
 
-    ' Lets WaitForm find the windows of this application domain.
-    Public Sub WatchForms()
-        Static blnWatching As Boolean
-        If Not blnWatching Then Application.AddMessageFilter(New FormSpy())
-        blnWatching = True
+    Private Sub RunDriver()
+        Dim driver As String() = Environment.GetEnvironmentVariable("ZENVAVEX_TEST_DRIVER").Split("."c)
+        Try
+            Type.GetType("ZenvaVex.Tests." & driver(0)).GetMethod(driver(1)).Invoke(Nothing, Nothing)
+        Catch ex As Threading.ThreadAbortException
+        Catch ex As Exception
+            Console.WriteLine(ex.ToString())
+            Environment.Exit(1)
+        End Try
     End Sub
 
     ' Waits for a shown window by its Name or, for a message box, its type's name.
@@ -89,21 +107,28 @@ Public Module ProgramRun
         Throw New TimeoutException("no window " & name)
     End Function
 
-    ' Reads the text of the next message box and closes it.
-    Public Function ReadDialog() As String
+    ' Prints the text of the next message box, closes it and waits until its loop has ended
+    ' (ShowDialog destroys the handle then).
+    Public Sub PrintDialog()
         Dim dialog As Form = WaitForm("MessageBoxForm")
-        Dim text As String = dialog.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(dialog)
+        Console.WriteLine("[dialog] " & dialog.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(dialog))
         SyncLock m_forms
             m_forms.Remove(dialog)
         End SyncLock
         dialog.Invoke(Sub() dialog.Close())
-        Return text
-    End Function
+        WaitClosed(dialog)
+    End Sub
+
+    Public Sub WaitClosed(ByVal form As Form)
+        Do While form.IsHandleCreated
+            Threading.Thread.Sleep(50)
+        Loop
+    End Sub
 
     ' Prints the text of every message box until the program ends.
     Public Sub PrintDialogs()
         Do
-            Console.WriteLine("[dialog] " & ReadDialog())
+            PrintDialog()
         Loop
     End Sub
 
@@ -120,6 +145,7 @@ Public Module ProgramRun
         form.BeginInvoke(Sub() CType(form.Controls(button), Button).PerformClick())
     End Sub
 
+    ' Lets WaitForm find the windows of this application domain.
     Private Class FormSpy
         Implements IMessageFilter
 

@@ -12,6 +12,7 @@ Public Class SettingsScreenTests
         Dim home As String = NewHome()
         m_objRegistry.gfnc_blnSetRegistry("ZenvaVex", "SendMailAddress", "from@example.com")
         m_objRegistry.gfnc_blnSetRegistry("ZenvaVex", "ReceiveMailAddress", "to@example.com")
+
         Dim output As String = Run(home, "SettingsScreenTests.ShowsStoredAddressesDriver")
 
         Assert.Equal("ZenvaVex|from@example.com|to@example.com", output.Trim())
@@ -49,9 +50,9 @@ Public Class SettingsScreenTests
 
         Dim output As String = Run(home, "SettingsScreenTests.EntryShowsErrorsDriver")
 
-        Assert.Equal({"送信元メールアドレスを指定してください送信先メールアドレスを指定してください",
-                      "送信元メールアドレスの詳細情報を登録してください正しい送信先メールアドレスを指定してください",
-                      "正しい送信元メールアドレスを指定してください"},
+        Assert.Equal({"[dialog] 送信元メールアドレスを指定してください送信先メールアドレスを指定してください",
+                      "[dialog] 送信元メールアドレスの詳細情報を登録してください正しい送信先メールアドレスを指定してください",
+                      "[dialog] 正しい送信元メールアドレスを指定してください"},
                      output.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries))
         Assert.Equal("|", StoredAddresses())
     End Sub
@@ -62,7 +63,7 @@ Public Class SettingsScreenTests
             SetText(form, "txtSendMailAddress", addresses(0))
             SetText(form, "txtReceiveMailAddress", addresses(1))
             Click(form, "cmdEntry")
-            Console.WriteLine(ReadDialog())
+            PrintDialog()
         Next
         form.Invoke(Sub() form.Close())
     End Sub
@@ -75,7 +76,7 @@ Public Class SettingsScreenTests
 
         Dim output As String = Run(home, "SettingsScreenTests.DetailScreenDriver")
 
-        Assert.Equal({"送信元メールアドレスを指定してください", "Old name|True|False"}, output.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries))
+        Assert.Equal({"[dialog] 送信元メールアドレスを指定してください", "Old name|True|False"}, output.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries))
         Dim objMailInfo As New entMailInfoD("from@example.com")
         Assert.Equal({"New name", "smtp.example.com", "587", "True", "False", "smtpuser", "smtppass", "pop.example.com", "110", "popuser", "poppass"},
                      {objMailInfo.MailName, objMailInfo.SmtpServer, objMailInfo.SmtpPort, objMailInfo.Authenticate, objMailInfo.Same, objMailInfo.SmtpUserID,
@@ -86,7 +87,7 @@ Public Class SettingsScreenTests
     Public Shared Sub DetailScreenDriver()
         Dim form As Form = WaitForm("Form1")
         Click(form, "cmdGuide")
-        Console.WriteLine(ReadDialog())
+        PrintDialog()
         SetText(form, "txtSendMailAddress", " from@example.com ")
         Click(form, "cmdGuide")
         Dim detail As Form = WaitForm("frmMailInfo")
@@ -102,9 +103,7 @@ Public Class SettingsScreenTests
                           chkSame.Checked = False
                       End Sub)
         Click(detail, "cmdEntry")
-        Do While detail.Visible
-            Threading.Thread.Sleep(100)
-        Loop
+        WaitClosed(detail)
         Click(form, "cmdCancel")
     End Sub
 

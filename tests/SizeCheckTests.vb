@@ -1,5 +1,3 @@
-Imports System.Text.RegularExpressions
-
 ' The size check: ZenvaVex <file> [limit].
 Public Class SizeCheckTests
 
