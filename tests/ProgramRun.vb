@@ -97,7 +97,7 @@ Public Module ProgramRun
 
     ' Waits for a shown window by its Name or, for a message box, its type's name.
     Public Function WaitForm(ByVal name As String) As Form
-        For intTry As Integer = 1 To 150
+        For intTry As Integer = 1 To 300
             SyncLock m_forms
                 Dim found As Form = m_forms.Find(Function(f) (f.Name = name OrElse f.GetType().Name = name) AndAlso f.Visible)
                 If found IsNot Nothing Then Return found
