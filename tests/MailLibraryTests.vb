@@ -4,8 +4,6 @@ Imports System.Text
 ' a process of their own, since they may open the detail screen.
 Public Class MailLibraryTests
 
-    Private ReadOnly m_objRegistry As New edtRegistryD()
-
     ' Answers the detail screen that the library opens when the sender has no server stored.
     Private Shared Sub RegisterServer(ByVal field As String)
         Dim thread As New Threading.Thread(
@@ -18,16 +16,10 @@ Public Class MailLibraryTests
         thread.Start()
     End Sub
 
-    Private Sub StoreRecord(ByVal ParamArray fields() As String)
-        For Each field As String In fields
-            m_objRegistry.gfnc_blnSetRegistry("from@example.com", field.Split("="c)(0), field.Split("="c)(1))
-        Next
-    End Sub
-
     <Fact>
     Public Sub SendsThroughTheSendersSmtpServer()
         Dim home As String = NewHome()
-        StoreRecord("SmtpUserID=smtpuser", "SmtpPassword=smtppass")
+        Store("from@example.com", "SmtpUserID=smtpuser", "SmtpPassword=smtppass")
         Using smtp As New SmtpListener(25)
             Assert.Equal("True", RunAlone(home, "MailLibraryTests.SendDriver").Trim())
 
@@ -52,7 +44,7 @@ Public Class MailLibraryTests
         Dim home As String = NewHome()
         Dim jis As Encoding = Encoding.GetEncoding("iso-2022-jp")
         Using pop3 As New Pop3Responder()
-            StoreRecord("Pop3Port=" & pop3.Port, "Pop3UserID=popuser", "Pop3Password=poppass")
+            Store("from@example.com", "Pop3Port=" & pop3.Port, "Pop3UserID=popuser", "Pop3Password=poppass")
             pop3.Messages.Add("To: <to@example.com>" & vbCrLf & "From: <from@example.com>" & vbCrLf & "Date: Tue, 15 Dec 2026 09:30:05 +0900" & vbCrLf &
                               "Subject: Plain subject" & vbCrLf & "Content-Transfer-Encoding: 7bit" & vbCrLf & vbCrLf & "First body")
             pop3.Messages.Add("To: <to@example.com>," & vbCrLf & " <to2@example.com>" & vbCrLf & "From: <other@example.com>" & vbCrLf & "Cc: <cc@example.com>" & vbCrLf &

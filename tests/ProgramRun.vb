@@ -19,6 +19,14 @@ Public Module ProgramRun
         Return home
     End Function
 
+    ' Stores "Name=value" fields in the registry under the key, as the program's own classes do.
+    Public Sub Store(ByVal key As String, ByVal ParamArray fields() As String)
+        Dim objRegistry As New edtRegistryD()
+        For Each field As String In fields
+            objRegistry.gfnc_blnSetRegistry(key, field.Split("="c)(0), field.Split("="c)(1))
+        Next
+    End Sub
+
     Private Function CreateHome() As String
         Dim home As String = IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName())
         IO.Directory.CreateDirectory(home)

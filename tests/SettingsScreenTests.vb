@@ -10,8 +10,7 @@ Public Class SettingsScreenTests
     <Fact>
     Public Sub ShowsStoredAddresses()
         Dim home As String = NewHome()
-        m_objRegistry.gfnc_blnSetRegistry("ZenvaVex", "SendMailAddress", "from@example.com")
-        m_objRegistry.gfnc_blnSetRegistry("ZenvaVex", "ReceiveMailAddress", "to@example.com")
+        Store("ZenvaVex", "SendMailAddress=from@example.com", "ReceiveMailAddress=to@example.com")
 
         Dim output As String = Run(home, "SettingsScreenTests.ShowsStoredAddressesDriver")
 
@@ -27,7 +26,7 @@ Public Class SettingsScreenTests
     <Fact>
     Public Sub EntryStoresTrimmedAddresses()
         Dim home As String = NewHome()
-        m_objRegistry.gfnc_blnSetRegistry("from@example.com", "MailName", "Sender")
+        Store("from@example.com", "MailName=Sender")
 
         Dim output As String = Run(home, "SettingsScreenTests.EntryStoresTrimmedAddressesDriver")
 
@@ -46,7 +45,7 @@ Public Class SettingsScreenTests
     <Fact>
     Public Sub EntryShowsSenderAndReceiverErrorsInOneDialog()
         Dim home As String = NewHome()
-        m_objRegistry.gfnc_blnSetRegistry("from.example.com", "MailName", "Sender")
+        Store("from.example.com", "MailName=Sender")
 
         Dim output As String = Run(home, "SettingsScreenTests.EntryShowsErrorsDriver")
 
@@ -71,8 +70,7 @@ Public Class SettingsScreenTests
     <Fact>
     Public Sub DetailScreenShowsAndStoresTheSendersRecord()
         Dim home As String = NewHome()
-        m_objRegistry.gfnc_blnSetRegistry("from@example.com", "MailName", "Old name")
-        m_objRegistry.gfnc_blnSetRegistry("from@example.com", "Same", "True")
+        Store("from@example.com", "MailName=Old name", "Same=True")
 
         Dim output As String = Run(home, "SettingsScreenTests.DetailScreenDriver")
 
@@ -110,7 +108,7 @@ Public Class SettingsScreenTests
     <Fact>
     Public Sub CancelClosesWithoutStoring()
         Dim home As String = NewHome()
-        m_objRegistry.gfnc_blnSetRegistry("from@example.com", "MailName", "Sender")
+        Store("from@example.com", "MailName=Sender")
 
         Assert.Equal("", Run(home, "SettingsScreenTests.CancelDriver"))
         Assert.Equal("|", StoredAddresses())

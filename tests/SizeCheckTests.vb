@@ -1,16 +1,11 @@
 ' The size check: ZenvaVex <file> [limit].
 Public Class SizeCheckTests
 
-    Private ReadOnly m_objRegistry As New edtRegistryD()
-
     ' Stores both addresses and a sender record whose SMTP server is the given port on 127.0.0.1.
     Private Function Prepare(ByVal smtpPort As Integer, ByVal ParamArray record() As String) As String
         Dim home As String = NewHome()
-        m_objRegistry.gfnc_blnSetRegistry("ZenvaVex", "SendMailAddress", "from@example.com")
-        m_objRegistry.gfnc_blnSetRegistry("ZenvaVex", "ReceiveMailAddress", "to@example.com")
-        For Each field As String In {"MailName=送信者", "SmtpServer=127.0.0.1", "SmtpPort=" & smtpPort}.Concat(record)
-            m_objRegistry.gfnc_blnSetRegistry("from@example.com", field.Split("="c)(0), field.Split("="c)(1))
-        Next
+        Store("ZenvaVex", "SendMailAddress=from@example.com", "ReceiveMailAddress=to@example.com")
+        Store("from@example.com", {"MailName=送信者", "SmtpServer=127.0.0.1", "SmtpPort=" & smtpPort}.Concat(record).ToArray())
         Return home
     End Function
 
