@@ -41,6 +41,7 @@ Public Class SizeCheckTests
         For Each limitCase As Object() In {
                 ({"100", 101L, "   101 B", "   100 B"}),
                 ({"100b", 101L, "   101 B", "   100 B"}),
+                ({"100", 1000000L, "1,000,000 B", "   100 B"}),
                 ({"2KB", 3000L, "     3 KB", "     2 KB"}),
                 ({"1M", 1572864L, "     2 MB", "     1 MB"}),
                 ({"1GB", 1073741825L, "     1 GB", "     1 GB"}),

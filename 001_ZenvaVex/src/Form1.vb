@@ -76,7 +76,7 @@ Public Class Form1
                                     lngX = Mid(chkX, 1, chkX.Length - 1)
                                     strUnit2 = Mid(chkX, chkX.Length).ToUpper
 
-                                ElseIf IsNumeric(Mid(chkX, 1, chkX.Length - 2)) Then
+                                ElseIf chkX.Length > 1 AndAlso IsNumeric(Mid(chkX, 1, chkX.Length - 2)) Then
                                     '単位が２文字の場合　（つまりKB等）
                                     lngX = Mid(chkX, 1, chkX.Length - 2)
                                     strUnit2 = Mid(chkX, chkX.Length - 1).ToUpper
@@ -138,13 +138,13 @@ Public Class Form1
                             ' Division gives a Double that is rounded on assignment to Long. For
                             ' example, 1536 bytes becomes 2 KB.
                             lngX = curObj / lngObj
-                            ' Padding with five spaces and keeping the last six characters
-                            ' right-aligns the figure. For example, "3,072" becomes " 3,072".
+                            ' Padding with five spaces and keeping the last six characters, or the whole
+                            ' figure when it is longer, right-aligns it. For example, "3,072" becomes " 3,072".
                             chkX = Space(5) & Format(lngX, "#,##0")
-                            strErrMsg = strErrMsg & "ファイルサイズ：" & Mid(chkX, chkX.Length - 5) & strUnit & vbCrLf
+                            strErrMsg = strErrMsg & "ファイルサイズ：" & Mid(chkX, Math.Min(chkX.Length - 5, 6)) & strUnit & vbCrLf
                             lngX = curMin / lngObj
                             chkX = Space(5) & Format(lngX, "#,##0")
-                            strErrMsg = strErrMsg & "リミットサイズ：" & Mid(chkX, chkX.Length - 5) & strUnit & vbCrLf
+                            strErrMsg = strErrMsg & "リミットサイズ：" & Mid(chkX, Math.Min(chkX.Length - 5, 6)) & strUnit & vbCrLf
 
                             ' After a successful send the text is cleared, so no dialog appears.
                             ' On failure the alert text is shown locally instead.
