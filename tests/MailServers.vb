@@ -1,6 +1,8 @@
 Imports System.IO
 Imports System.Net
+Imports System.Net.Security
 Imports System.Net.Sockets
+Imports System.Security.Cryptography.X509Certificates
 Imports System.Text
 
 ' Small mail servers on 127.0.0.1 for the tests: each serves its clients one after another on
@@ -59,7 +61,11 @@ Public Class SmtpListener
         Public Recipients As New List(Of String)
         Public Login As String
         Public Message As MimeKit.MimeMessage
+        Public Secure As Boolean
     End Class
+
+    ' The certificate offered with STARTTLS, made once beside the tests; a driver trusts it alone.
+    Public Shared ReadOnly CertificatePath As String = IO.Path.Combine(AppContext.BaseDirectory, "smtp.pfx")
 
     Public ReadOnly Mails As New List(Of Mail)
 
@@ -75,7 +81,18 @@ Public Class SmtpListener
             Dim verb As String = line.Split(" "c)(0).ToUpperInvariant()
             Select Case verb
                 Case "EHLO"
-                    writer.WriteLine("250-localhost" & vbCrLf & "250 AUTH LOGIN")
+                    writer.WriteLine("250-localhost" & vbCrLf & "250-STARTTLS" & vbCrLf & "250 AUTH LOGIN")
+                Case "STARTTLS"
+                    writer.WriteLine("220 go on")
+                    If Not File.Exists(CertificatePath) Then
+                        Process.Start("sh", "-c 'openssl req -x509 -newkey rsa:2048 -noenc -days 36500 -subj /CN=127.0.0.1 -keyout ""$0.pem"" -out ""$0.pem"" && " &
+                                      "openssl pkcs12 -export -in ""$0.pem"" -out ""$0"" -passout pass: -keypbe PBE-SHA1-3DES -certpbe PBE-SHA1-3DES -macalg sha1' """ & CertificatePath & """").WaitForExit()
+                    End If
+                    Dim tls As New SslStream(reader.BaseStream)
+                    tls.AuthenticateAsServer(New X509Certificate2(CertificatePath))
+                    reader = New StreamReader(tls, reader.CurrentEncoding)
+                    writer = New StreamWriter(tls, writer.Encoding) With {.NewLine = vbCrLf, .AutoFlush = True}
+                    mail.Secure = True
                 Case "AUTH"
                     writer.WriteLine("334 VXNlcm5hbWU6")
                     Dim user As String = FromBase64(reader.ReadLine())
@@ -115,6 +132,7 @@ Public Class Pop3Responder
 
     Public ReadOnly Messages As New List(Of String)
     Public Login As String
+    Public HangUpOnRetr As Boolean
 
     Public Sub New()
         MyBase.New(0)
@@ -136,6 +154,7 @@ Public Class Pop3Responder
                 Case "STAT"
                     writer.WriteLine("+OK " & Messages.Count & " " & Messages.Sum(Function(m) m.Length))
                 Case "RETR"
+                    If HangUpOnRetr Then Return
                     writer.Write("+OK" & vbCrLf & Messages(words(1) - 1) & vbCrLf & "." & vbCrLf)
                 Case "DELE"
                     deleted.Add(Messages(words(1) - 1))

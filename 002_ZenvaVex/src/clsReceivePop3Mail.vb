@@ -113,9 +113,10 @@ Public Class clsReceivePop3Mail
                     strToAddress = Nothing
                     blnEncode = -9
 
+                    Directory.CreateDirectory("c:\temp\")
                     objStream2 = New System.IO.StreamWriter("c:\temp\" & _
                                                             Format(Now, "yyyyMMdd_HHmmss") & _
-                                                            ".txt", False, Encoding.GetEncoding("shift_jis"))
+                                                            "_" & (intIndex1 + 1).ToString() & ".txt", False, Encoding.GetEncoding("shift_jis"))
                     For intIndex2 = 0 To strAddresses.Length - 1
 
                         If blnEncode >= 0 Then
@@ -123,7 +124,7 @@ Public Class clsReceivePop3Mail
                         End If
 
                         Select Case True
-                            Case InStr(strAddresses(intIndex2), "To: <") > 0, _
+                            Case strAddresses(intIndex2).Trim Like "To: *<*", _
                               blnToAddresses = True
                                 strTmp = strAddresses(intIndex2).Trim
                                 strTmp = Mid(strTmp, InStr(strTmp, "<") + 1)
@@ -140,18 +141,17 @@ Public Class clsReceivePop3Mail
                                 Else
                                     intToAddressCnt = 0
                                     blnToAddresses = False
+                                    alyMails(intMailIndex).ToAddresses = strToAddress
+                                    strToAddress = Nothing
                                 End If
 
-                            Case InStr(strAddresses(intIndex2), "From: <") > 0
-                                alyMails(intMailIndex).ToAddresses = strToAddress
-                                strToAddress = Nothing
-
+                            Case strAddresses(intIndex2).Trim Like "From: *<*"
                                 strTmp = strAddresses(intIndex2).Trim
                                 strTmp = Mid(strTmp, InStr(strTmp, "<") + 1)
                                 strTmp = Mid(strTmp, 1, InStr(strTmp, ">") - 1)
                                 alyMails(intMailIndex).FromAddress = strTmp
 
-                            Case InStr(strAddresses(intIndex2), "Cc: <") > 0, _
+                            Case strAddresses(intIndex2).Trim Like "Cc: *<*", _
                                  blnCcAddresses = True
                                 strTmp = strAddresses(intIndex2).Trim
                                 strTmp = Mid(strTmp, InStr(strTmp, "<") + 1)
@@ -168,22 +168,21 @@ Public Class clsReceivePop3Mail
                                 Else
                                     intCcAddressCnt = 0
                                     blnCcAddresses = False
+                                    alyMails(intMailIndex).CcAddresses = strToAddress
+                                    strToAddress = Nothing
                                 End If
 
                             Case InStr(strAddresses(intIndex2), "Date: ") > 0
-                                alyMails(intMailIndex).CcAddresses = strToAddress
-                                strToAddress = Nothing
-
                                 strTmp = strAddresses(intIndex2).Trim
                                 strTmp = Mid(strTmp, InStr(strTmp, ",") + 1)
-                                strTmp = Mid(strTmp, 1, InStr(strTmp, "+") - 1)
+                                strTmp = Mid(strTmp, 1, InStrRev(strTmp, " ") - 1)
                                 alyMails(intMailIndex).SendDateTime = mfnc_datSendDateTime(strTmp)
 
                             Case InStr(strAddresses(intIndex2), "Subject: ") > 0
                                 strTmp = strAddresses(intIndex2).Trim
                                 strTmps = strTmp.Split("?")
-                                If strTmps.Length = 1 Then
-                                    strTmps = (strTmps(0).Split(":"))
+                                If InStr(strTmp, "=?") = 0 Then
+                                    strTmps = strTmp.Split(New Char() {":"c}, 2)
                                     alyMails(intMailIndex).Subject = strTmps(1).Trim
                                 Else
                                     Dim bytStringReceive() As Byte = Convert.FromBase64String(strTmps(3))
@@ -224,6 +223,7 @@ Public Class clsReceivePop3Mail
                 If objStream IsNot Nothing Then
                     objStream.Close()
                 End If
+                If objStream2 IsNot Nothing Then objStream2.Close()
 
                 objTcp.Close()
             End Try
@@ -302,6 +302,9 @@ Public Class clsReceivePop3Mail
         Dim ms As MemoryStream = New MemoryStream()
         Do
             readSize = stream.Read(readBuffer, 0, readBuffer.Length)
+            If readSize = 0 Then
+                Throw New ApplicationException("Connection closed")
+            End If
             'åªç›ÇÃÉoÉbÉtÉ@ÇÃÇ»Ç©Ç…
             ms.Write(readBuffer, 0, readSize)
             msg = enc.GetString(ms.ToArray)
@@ -349,7 +352,7 @@ Public Class clsReceivePop3Mail
                                 ByVal enc As Encoding)
         Dim sendBytes() As Byte = enc.GetBytes(msg)
         stream.Write(sendBytes, 0, sendBytes.Length)
-        Console.Write("C: " + msg)
+        Console.Write("C: " + If(msg.StartsWith("PASS "), "PASS ****" & vbCrLf, msg))
     End Sub
 
     Private Shared Sub SendData(ByVal stream As NetworkStream, _

@@ -37,7 +37,7 @@ Public Class clsSendSmtpMail
                 If ioEntMailInfo.SmtpServer <> "" Then
                     smtp.Host = ioEntMailInfo.SmtpServer
                     smtp.Credentials = New System.Net.NetworkCredential(CStr(ioEntMailInfo.SmtpUserID), CStr(ioEntMailInfo.SmtpPassword))
-                    smtp.EnableSsl = False
+                    smtp.EnableSsl = (ioEntMailInfo.SmtpUserID <> "")
                     smtp.Send(msg)
                     blnSend = True
                 End If
@@ -46,6 +46,7 @@ Public Class clsSendSmtpMail
 
             Finally
                 msg.Dispose()
+                If smtp IsNot Nothing Then smtp.Dispose()
             End Try
 
         End If
