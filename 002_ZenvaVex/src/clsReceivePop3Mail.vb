@@ -31,7 +31,7 @@ Public Class clsReceivePop3Mail
         Dim objStream As NetworkStream
 
         Dim strResult As String = ""
-        Dim strAddresses() As String
+        Dim strLines() As String
         Dim strTmps() As String
 
         Dim strTmp As String
@@ -42,19 +42,19 @@ Public Class clsReceivePop3Mail
         Dim strToAddress() As String
 
         Dim alyMails() As ReceiveMail
-        Dim objStream2 As StreamWriter
+        Dim objWriter As StreamWriter
 
         Dim objEntMailInfo As entMailInfoD
         Dim blnMailInfo As Boolean
 
-        Dim blnEncode As Integer
+        Dim intEncode As Integer
 
         objStream = Nothing
 
         objEntMailInfo = New entMailInfoD(strFromAddress)
         blnMailInfo = False
 
-        strAddresses = Nothing
+        strLines = Nothing
         strToAddress = Nothing
         strTmps = Nothing
         strTmp = ""
@@ -62,7 +62,7 @@ Public Class clsReceivePop3Mail
         blnToAddresses = False
         intCcAddressCnt = 0
         blnCcAddresses = False
-        blnEncode = -9
+        intEncode = -9
         intMailIndex = 0
 
         If objEntMailInfo.Pop3Server = "" Then
@@ -106,35 +106,35 @@ Public Class clsReceivePop3Mail
                     SendData(objStream, "RETR " & (intIndex1 + 1).ToString() & vbCrLf)
                     strResult = ReceiveData(objStream, True)
 
-                    strAddresses = strResult.Substring(strResult.IndexOf(vbCrLf) + 2).Split(vbCrLf)
+                    strLines = strResult.Substring(strResult.IndexOf(vbCrLf) + 2).Split(vbCrLf)
 
                     intToAddressCnt = 0
                     intCcAddressCnt = 0
                     strToAddress = Nothing
-                    blnEncode = -9
+                    intEncode = -9
 
                     Directory.CreateDirectory("c:\temp\")
-                    objStream2 = New System.IO.StreamWriter("c:\temp\" & _
-                                                            Format(Now, "yyyyMMdd_HHmmss") & _
-                                                            "_" & (intIndex1 + 1).ToString() & ".txt", False, Encoding.GetEncoding("shift_jis"))
-                    For intIndex2 = 0 To strAddresses.Length - 1
+                    objWriter = New System.IO.StreamWriter("c:\temp\" & _
+                                                           Format(Now, "yyyyMMdd_HHmmss") & _
+                                                           "_" & (intIndex1 + 1).ToString() & ".txt", False, Encoding.GetEncoding("shift_jis"))
+                    For intIndex2 = 0 To strLines.Length - 1
 
-                        If blnEncode >= 0 Then
-                            blnEncode = blnEncode + 1
+                        If intEncode >= 0 Then
+                            intEncode = intEncode + 1
                         End If
 
                         Select Case True
-                            Case strAddresses(intIndex2).Trim Like "To: *<*", _
+                            Case strLines(intIndex2).Trim Like "To: *<*", _
                               blnToAddresses = True
-                                strTmp = strAddresses(intIndex2).Trim
+                                strTmp = strLines(intIndex2).Trim
                                 strTmp = Mid(strTmp, InStr(strTmp, "<") + 1)
                                 strTmp = Mid(strTmp, 1, InStr(strTmp, ">") - 1)
 
                                 ReDim Preserve strToAddress(intToAddressCnt)
                                 strToAddress(intToAddressCnt) = strTmp
 
-                                If Mid(strAddresses(intIndex2).Trim, _
-                                   strAddresses(intIndex2).Trim.Length, _
+                                If Mid(strLines(intIndex2).Trim, _
+                                   strLines(intIndex2).Trim.Length, _
                                    1) = "," Then
                                     intToAddressCnt = intToAddressCnt + 1
                                     blnToAddresses = True
@@ -145,23 +145,23 @@ Public Class clsReceivePop3Mail
                                     strToAddress = Nothing
                                 End If
 
-                            Case strAddresses(intIndex2).Trim Like "From: *<*"
-                                strTmp = strAddresses(intIndex2).Trim
+                            Case strLines(intIndex2).Trim Like "From: *<*"
+                                strTmp = strLines(intIndex2).Trim
                                 strTmp = Mid(strTmp, InStr(strTmp, "<") + 1)
                                 strTmp = Mid(strTmp, 1, InStr(strTmp, ">") - 1)
                                 alyMails(intMailIndex).FromAddress = strTmp
 
-                            Case strAddresses(intIndex2).Trim Like "Cc: *<*", _
+                            Case strLines(intIndex2).Trim Like "Cc: *<*", _
                                  blnCcAddresses = True
-                                strTmp = strAddresses(intIndex2).Trim
+                                strTmp = strLines(intIndex2).Trim
                                 strTmp = Mid(strTmp, InStr(strTmp, "<") + 1)
                                 strTmp = Mid(strTmp, 1, InStr(strTmp, ">") - 1)
 
                                 ReDim Preserve strToAddress(intCcAddressCnt)
                                 strToAddress(intCcAddressCnt) = strTmp
 
-                                If Mid(strAddresses(intIndex2).Trim, _
-                                   strAddresses(intIndex2).Trim.Length, _
+                                If Mid(strLines(intIndex2).Trim, _
+                                   strLines(intIndex2).Trim.Length, _
                                    1) = "," Then
                                     intCcAddressCnt = intCcAddressCnt + 1
                                     blnCcAddresses = True
@@ -172,14 +172,14 @@ Public Class clsReceivePop3Mail
                                     strToAddress = Nothing
                                 End If
 
-                            Case InStr(strAddresses(intIndex2), "Date: ") > 0
-                                strTmp = strAddresses(intIndex2).Trim
+                            Case InStr(strLines(intIndex2), "Date: ") > 0
+                                strTmp = strLines(intIndex2).Trim
                                 strTmp = Mid(strTmp, InStr(strTmp, ",") + 1)
                                 strTmp = Mid(strTmp, 1, InStrRev(strTmp, " ") - 1)
                                 alyMails(intMailIndex).SendDateTime = mfnc_datSendDateTime(strTmp)
 
-                            Case InStr(strAddresses(intIndex2), "Subject: ") > 0
-                                strTmp = strAddresses(intIndex2).Trim
+                            Case InStr(strLines(intIndex2), "Subject: ") > 0
+                                strTmp = strLines(intIndex2).Trim
                                 strTmps = strTmp.Split("?")
                                 If InStr(strTmp, "=?") = 0 Then
                                     strTmps = strTmp.Split(New Char() {":"c}, 2)
@@ -191,21 +191,20 @@ Public Class clsReceivePop3Mail
 
                                 End If
 
-                            Case InStr(strAddresses(intIndex2), "Content-Transfer-Encoding: ") > 0
-                                blnEncode = 0
+                            Case InStr(strLines(intIndex2), "Content-Transfer-Encoding: ") > 0
+                                intEncode = 0
 
-                            Case blnEncode > 0
+                            Case intEncode > 0
                                 alyMails(intMailIndex).Body = alyMails(intMailIndex).Body & _
-                                                              strAddresses(intIndex2).Trim & _
+                                                              strLines(intIndex2).Trim & _
                                                               vbCrLf
                         End Select
 
-                        objStream2.WriteLine(strAddresses(intIndex2))
+                        objWriter.WriteLine(strLines(intIndex2))
 
                     Next intIndex2
 
-                    objStream2.Close()
-                    objStream2.Close()
+                    objWriter.Close()
 
                     If blnDelete Then
                         SendData(objStream, "DELE " & (intIndex1 + 1).ToString() & vbCrLf)
@@ -223,7 +222,7 @@ Public Class clsReceivePop3Mail
                 If objStream IsNot Nothing Then
                     objStream.Close()
                 End If
-                If objStream2 IsNot Nothing Then objStream2.Close()
+                If objWriter IsNot Nothing Then objWriter.Close()
 
                 objTcp.Close()
             End Try
