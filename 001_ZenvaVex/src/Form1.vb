@@ -209,7 +209,7 @@ Public Class Form1
         If strSendMailAddress.Length > 0 Then
             objMailInfo = New entMailInfoD(strSendMailAddress)
             ' The sender's detail record must have a name before the address format is checked.
-            If objMailInfo.MailName.ToString.Trim.Length = 0 Then
+            If objMailInfo.MailName.Trim.Length = 0 Then
                 strErrMsg = "送信元メールアドレスの詳細情報を登録してください"
             ElseIf InStr(strSendMailAddress, "@") = 0 Then
                 strErrMsg = "正しい送信元メールアドレスを指定してください"
@@ -248,7 +248,6 @@ Public Class Form1
         blnRes = False
         blnError = False
         Try
-            Dim objRegistry As New edtRegistryD
             Dim strPass As String
             Dim strSendMailAddress As String
             Dim strReceiveMailAddress As String

@@ -36,7 +36,7 @@ Public Class clsSendSmtpMail
 
                 If ioEntMailInfo.SmtpServer <> "" Then
                     smtp.Host = ioEntMailInfo.SmtpServer
-                    smtp.Credentials = New System.Net.NetworkCredential(CStr(ioEntMailInfo.SmtpUserID), CStr(ioEntMailInfo.SmtpPassword))
+                    smtp.Credentials = New System.Net.NetworkCredential(ioEntMailInfo.SmtpUserID, ioEntMailInfo.SmtpPassword)
                     smtp.EnableSsl = (ioEntMailInfo.SmtpUserID <> "")
                     smtp.Send(msg)
                     blnSend = True
